@@ -227,7 +227,7 @@ Public Class FrmActMain1Ass
 
         With DG_actMain1Ass
 
-            .DataSource = LoadGrid1Data(,,,,, XSSHtmlEncodeV1(ctl_WhereSql.Value, 0), XSSHtmlEncodeV1(ctl_OrderSql.Value, 0))
+            .DataSource = LoadGrid1Data()
 
             BindFlag = True
         End With
@@ -324,7 +324,7 @@ Public Class FrmActMain1Ass
         ctl_OrderSql.Value = strOrderSql
 
         With DG_actMain1Ass
-            .DataSource = DAL.ActMain1Ass.GetSelectDT(intDefAcmYear, intDefAcmNo, intDefAcmNo1, intDefAssNo, , , strOrderSql)
+            .DataSource = LoadGrid1Data()
             .DataBind()
         End With
 

@@ -130,6 +130,7 @@ Public Class FrmActMain1AssSearch
             objCol.Add(DBSQLTool.GetSqlParameter("@parAcmMemo", "%" & Defense_XSS.XSSHtmlEncodeV1(ctl_AcmMemo.Text, 0) & "%", SqlDbType.NVarChar))
         End If
 
+        If ctl_OrderSql.Value <> "" Then strSQL &= " Order By " & ctl_OrderSql.Value
 
         Return DBSQLTool.GetDBTable(strSQL, objCol)
     End Function
