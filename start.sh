@@ -15,8 +15,9 @@ echo $! > .run/sql.pid
 fastcgi-mono-server4 /applications=/:"$PWD/src" /socket=tcp:127.0.0.1:9000 > .run/fastcgi.log 2>&1 &
 echo $! > .run/fastcgi.pid
 nginx -p "$PWD/" -c host/nginx.conf -e .run/nginx-error.log
-for i in $(seq 60); do
+for i in $(seq 90); do
     curl -sf -o /dev/null http://127.0.0.1:8080/FrmM1GroupSearch.aspx && break
+    [ "$i" = 90 ] && { cat .run/*.log; echo "UI.VelvaVio.Web did not start"; exit 1; }
     sleep 1
 done
 echo "UI.VelvaVio.Web: http://127.0.0.1:8080/FrmActMain1AssSearch.aspx"

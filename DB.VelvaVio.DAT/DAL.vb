@@ -117,7 +117,7 @@ Namespace DAL
                     "Values (@acmYear, @acmNo, @acmNo1, @acmTopNo1, @acmSourNo1, @grpModifyUser, @grpModifyDTime)",
                     New DBBaseTool.ParameterCollection From {
                         GetSqlParameter("@acmYear", parAcmYear, SqlDbType.SmallInt), GetSqlParameter("@acmNo", parAcmNo, SqlDbType.Int),
-                        GetSqlParameter("@acmNo1", parAcmNo1, SqlDbType.Int), GetSqlParameter("@acmTopNo1", If(parAcmTopNo1 > 0, parAcmTopNo1, Nothing), SqlDbType.Int),
+                        GetSqlParameter("@acmNo1", parAcmNo1, SqlDbType.Int), GetSqlParameter("@acmTopNo1", If(parAcmTopNo1 > 0, CObj(parAcmTopNo1), Nothing), SqlDbType.Int),
                         GetSqlParameter("@acmSourNo1", parAcmSourNo1, SqlDbType.Int), GetSqlParameter("@grpModifyUser", parModifyUser, SqlDbType.NVarChar),
                         GetSqlParameter("@grpModifyDTime", parModifyDTime, SqlDbType.VarChar)}, parSqlCm)
         End Sub

@@ -67,7 +67,7 @@ Namespace MyCoreTools
                     End If
                     strMessage = "請輸入使用者名稱及工作年度。"
                 End If
-                .Response.ContentType = "text/html"
+                .Response.ContentType = "text/html; charset=utf-8"
                 .Response.Write("<!DOCTYPE html><html><head><meta charset=""utf-8""><title>登入</title></head><body><form method=""post"">" &
                                 "<p>" & strMessage & "</p>使用者名稱 <input name=""UserName""> 工作年度 <input name=""Year""> <input type=""submit"" value=""登入""></form></body></html>")
             End With
