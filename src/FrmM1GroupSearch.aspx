@@ -8,7 +8,7 @@
        文號 <asp:TextBox ID="ctl_acmWordNum" runat="server" />
        內容 <asp:TextBox ID="ctl_AcmMemo" runat="server" />
        <asp:Button ID="BtnSearch" runat="server" Text="查詢" /></p>
-    <asp:DataGrid ID="DG_actMain1" runat="server" AutoGenerateColumns="false" ShowHeader="true">
+    <asp:DataGrid ID="DG_actMain1" runat="server" AutoGenerateColumns="false">
         <Columns>
             <asp:BoundColumn DataField="acmWordNum" HeaderText="文號" />
             <asp:BoundColumn DataField="acmNo1" HeaderText="案件編號" />
