@@ -133,18 +133,22 @@ Module TdsServer
     ' TM_BEGIN_XACT (5), TM_COMMIT_XACT (7), TM_ROLLBACK_XACT (8), answered with ENVCHANGE 8, 9, 10.
     Sub Transaction(db As SqliteConnection, w As BinaryWriter, msg As Byte(), ByRef inTran As Boolean)
         Dim descriptor As Byte() = {8, 1, 0, 0, 0, 0, 0, 0, 0}
-        Select Case BitConverter.ToUInt16(msg, HeadersEnd(msg))
-            Case 5
-                Exec(db, "BEGIN IMMEDIATE") : inTran = True
-                EnvChange(w, 8, descriptor, {0})
-            Case 7
-                Exec(db, "COMMIT") : inTran = False
-                EnvChange(w, 9, {0}, descriptor)
-            Case 8
-                Exec(db, "ROLLBACK") : inTran = False
-                EnvChange(w, 10, {0}, descriptor)
-        End Select
-        Done(w, &HFD, 0, 0)
+        Try
+            Select Case BitConverter.ToUInt16(msg, HeadersEnd(msg))
+                Case 5
+                    Exec(db, "BEGIN IMMEDIATE") : inTran = True
+                    EnvChange(w, 8, descriptor, {0})
+                Case 7
+                    Exec(db, "COMMIT") : inTran = False
+                    EnvChange(w, 9, {0}, descriptor)
+                Case 8
+                    Exec(db, "ROLLBACK") : inTran = False
+                    EnvChange(w, 10, {0}, descriptor)
+            End Select
+            Done(w, &HFD, 0, 0)
+        Catch ex As SqliteException
+            SqlError(w, ex, &HFD)
+        End Try
     End Sub
 
     Sub Exec(db As SqliteConnection, sql As String)
@@ -209,7 +213,7 @@ Module TdsServer
     End Function
 
     ' Runs T-SQL on SQLite and writes its results: every result set, then a DONE with the rows
-    ' changed. A failure is sent as an ERROR token, so the client throws SqlException.
+    ' changed; a failure is sent as SqlError.
     Sub RunSql(db As SqliteConnection, w As BinaryWriter, sql As String, params As IEnumerable(Of SqliteParameter), doneToken As Byte, endToken As Byte)
         Dim start = w.BaseStream.Position
         sql = Regex.Replace(sql, "\bIsNull\s*\(", "ifnull(", RegexOptions.IgnoreCase)
@@ -228,13 +232,19 @@ Module TdsServer
             Done(w, endToken, 0, 0)
         Catch ex As SqliteException
             w.BaseStream.SetLength(start)
-            Dim text = Encoding.Unicode.GetBytes(ex.Message)
-            Dim server = BVarChar("VelvaVio")
-            w.Write(CByte(&HAA)) : w.Write(CUShort(4 + 1 + 1 + 2 + text.Length + server.Length + 1 + 4))
-            w.Write(50000) : w.Write(CByte(1)) : w.Write(CByte(16))
-            w.Write(CUShort(ex.Message.Length)) : w.Write(text) : w.Write(server) : w.Write(CByte(0)) : w.Write(1)
-            Done(w, endToken, 2, 0)
+            SqlError(w, ex, endToken)
         End Try
+    End Sub
+
+    ' SQLite's error as an ERROR token and the DONE that ends the request, so the client throws
+    ' SqlException with its message.
+    Sub SqlError(w As BinaryWriter, ex As SqliteException, endToken As Byte)
+        Dim text = Encoding.Unicode.GetBytes(ex.Message)
+        Dim server = BVarChar("VelvaVio")
+        w.Write(CByte(&HAA)) : w.Write(CUShort(4 + 1 + 1 + 2 + text.Length + server.Length + 1 + 4))
+        w.Write(50000) : w.Write(CByte(1)) : w.Write(CByte(16))
+        w.Write(CUShort(ex.Message.Length)) : w.Write(text) : w.Write(server) : w.Write(CByte(0)) : w.Write(1)
+        Done(w, endToken, 2, 0)
     End Sub
 
     ' A result set: columns typed by their values (all integers: BIGINT; all numbers: FLOAT; else
