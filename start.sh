@@ -4,7 +4,7 @@
 set -e
 cd "$(dirname "$0")"
 mkdir -p .run
-for p in .run/*.pid; do [ -f "$p" ] && kill "$(cat "$p")" 2>/dev/null; rm -f "$p"; done
+for p in .run/*.pid; do [ -f "$p" ] && { kill "$(cat "$p")" 2>/dev/null || true; }; rm -f "$p"; done
 [ "$1" = stop ] && exit 0
 if ! command -v fastcgi-mono-server4 nginx > /dev/null; then
     apt-get update && DEBIAN_FRONTEND=noninteractive apt-get install -y mono-fastcgi-server4 libmono-system-web4.0-cil libmono-i18n4.0-all mono-mcs nginx-light
