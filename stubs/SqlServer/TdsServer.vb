@@ -230,7 +230,7 @@ Module TdsServer
                 End Using
             End Using
             Done(w, endToken, 0, 0)
-        Catch ex As SqliteException
+        Catch ex As Exception When TypeOf ex Is SqliteException OrElse TypeOf ex Is InvalidOperationException
             w.BaseStream.SetLength(start)
             SqlError(w, ex, endToken)
         End Try
@@ -238,7 +238,7 @@ Module TdsServer
 
     ' SQLite's error as an ERROR token and the DONE that ends the request, so the client throws
     ' SqlException with its message.
-    Sub SqlError(w As BinaryWriter, ex As SqliteException, endToken As Byte)
+    Sub SqlError(w As BinaryWriter, ex As Exception, endToken As Byte)
         Dim text = Encoding.Unicode.GetBytes(ex.Message)
         Dim server = BVarChar("VelvaVio")
         w.Write(CByte(&HAA)) : w.Write(CUShort(4 + 1 + 1 + 2 + text.Length + server.Length + 1 + 4))
