@@ -3,10 +3,9 @@
 <html>
 <head><meta charset="utf-8" /><title>驗收單次資料</title>
 <script>
-    // The search condition typed in TBSearchSql goes to the server in ctl_WhereSql.
+    // The memo text typed in TBSearchSql goes to the server in ctl_WhereSql.
     function fnCallSearchDialog() {
-        var strWhere = document.getElementById('TBSearchSql').value;
-        document.getElementById('ctl_WhereSql').value = strWhere ? ' And (' + strWhere + ')' : '';
+        document.getElementById('ctl_WhereSql').value = document.getElementById('TBSearchSql').value;
     }
 </script>
 </head>
@@ -29,7 +28,7 @@
        <asp:Button ID="BtnCancel" runat="server" Text="取消" />
        <asp:Button ID="BtnSearch" runat="server" Text="查詢" />
        <asp:Button ID="BtnPrint" runat="server" Text="列印" OnClientClick="window.print();" />
-       查詢條件 <asp:TextBox ID="TBSearchSql" runat="server" /></p>
+       查詢驗收說明 <asp:TextBox ID="TBSearchSql" runat="server" /></p>
     <input type="hidden" id="ctl_WhereSql" runat="server" />
     <input type="hidden" id="ctl_OrderSql" runat="server" />
     <asp:DataGrid ID="DG_actMain1Ass" runat="server" AutoGenerateColumns="false" AllowPaging="true" PageSize="10" AllowSorting="true">

@@ -249,10 +249,16 @@ Public Class FrmActMain1Ass
         Dim intAcmNo As Integer = Val(GetCtrlVal("ctl_" & actMain1Ass.TableColName.acmNo) & "")
         Dim intAcmNo1 As Integer = Val(GetCtrlVal("ctl_" & actMain1Ass.TableColName.acmNo1) & "")
 
-        parWhereTxt = parWhereTxt & ctl_WhereSql.Value
-        parOrderTxt = parOrderTxt & ctl_OrderSql.Value
+        Dim objCol As New MyDBTools.DBBaseTool.ParameterCollection
+        If ctl_WhereSql.Value <> "" Then
+            parWhereTxt = parWhereTxt & " And assMemo Like @parWhere"
+            objCol.Add(GetSqlParameter("@parWhere", "%" & ctl_WhereSql.Value & "%", SqlDbType.NVarChar))
+        End If
+        If DG_actMain1Ass.Columns.Cast(Of DataGridColumn).Any(Function(c) c.SortExpression <> "" AndAlso {c.SortExpression & " ASC", c.SortExpression & " DESC"}.Contains(ctl_OrderSql.Value)) Then
+            parOrderTxt = parOrderTxt & ctl_OrderSql.Value
+        End If
 
-        Return DAL.ActMain1Ass.GetSelectData(intAcmYear, intAcmNo, intAcmNo1, parAssNo, parSelectTxt, parWhereTxt, parOrderTxt, , parSqlCm, parSqlCn, parSqlTrans)
+        Return DAL.ActMain1Ass.GetSelectData(intAcmYear, intAcmNo, intAcmNo1, parAssNo, parSelectTxt, parWhereTxt, parOrderTxt, objCol, parSqlCm, parSqlCn, parSqlTrans)
 
     End Function
 
@@ -300,7 +306,7 @@ Public Class FrmActMain1Ass
             strOrderSql = e.SortExpression & " ASC"
             strSortImp = "▲"
         Else
-            If ctl_OrderSql.Value.IndexOf(e.SortExpression) >= 0 Then
+            If ctl_OrderSql.Value.StartsWith(e.SortExpression & " ") Then
                 If ctl_OrderSql.Value.IndexOf("ASC") > 0 Then
                     strOrderSql = e.SortExpression & " DESC"
                     strSortImp = "▼"
@@ -355,9 +361,9 @@ Public Class FrmActMain1Ass
                     ViewState("strWorkStatus") = "edit" Or
                     ViewState("strWorkStatus") = "search" Then
 
-                    DirectCast(.Items(intI).Cells(0).Controls(0), LinkButton).Enabled = True
-                Else
                     DirectCast(.Items(intI).Cells(0).Controls(0), LinkButton).Enabled = False
+                Else
+                    DirectCast(.Items(intI).Cells(0).Controls(0), LinkButton).Enabled = True
                 End If
             Next
         End With
@@ -492,7 +498,6 @@ Public Class FrmActMain1Ass
     '编修功能的控制
     Private Sub BtnEdit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnEdit.Click
 
-        DisableGrid1LinkBtn()
         If DG_actMain1Ass.Items.Count > 0 Then
             If DG_actMain1Ass.SelectedIndex < 0 Or
                 DG_actMain1Ass.SelectedIndex > DG_actMain1Ass.Items.Count - 1 Then
@@ -501,6 +506,7 @@ Public Class FrmActMain1Ass
             End If
 
             ViewState("strWorkStatus") = "edit"
+            DisableGrid1LinkBtn()
             BtnAddStatus()
         Else
             WebMsgBox.Show("請點選一筆資料。")
@@ -558,7 +564,7 @@ Public Class FrmActMain1Ass
             Exit Sub
         End If
         ViewState("strWorkStatus") = "Delete"
-        UpdateDeleteData()
+        If UpdateDeleteData() = "N" Then Exit Sub
 
         '刪除該頁最後一筆資料時，顯示前1頁
         If DG_actMain1Ass.CurrentPageIndex <> 0 And DG_actMain1Ass.Items.Count = 1 Then
@@ -615,7 +621,7 @@ Public Class FrmActMain1Ass
         Try
             Dim di As DataGridItem = DG_actMain1Ass.Items(DG_actMain1Ass.SelectedIndex)
 
-            DAL.ActMain1Ass.DeleteData(Val(Replace(GetCtrlVal(di, "ctl_" & actMain1Ass.TableColName.acmYear), ",", "")), Val(Replace(GetCtrlVal(di, "ctl_" & actMain1Ass.TableColName.acmNo), ",", "")), Val(Replace(GetCtrlVal(di, "ctl_" & actMain1Ass.TableColName.acmNo1), ",", "")), Val(Replace(GetCtrlVal(di, "ctl_" & actMain1Ass.TableColName.assNo), ",", "")), Date.Now.ToShortTimeString, strLoginUserName, sqlCm, sqlCn, sqlTrans)
+            DAL.ActMain1Ass.DeleteData(Val(Replace(GetCtrlVal(di, "ctl_" & actMain1Ass.TableColName.acmYear), ",", "")), Val(Replace(GetCtrlVal(di, "ctl_" & actMain1Ass.TableColName.acmNo), ",", "")), Val(Replace(GetCtrlVal(di, "ctl_" & actMain1Ass.TableColName.acmNo1), ",", "")), Val(Replace(GetCtrlVal(di, "ctl_" & actMain1Ass.TableColName.assNo), ",", "")), Format(Now(), "yyyy/MM/dd HH:mm:ss"), strLoginUserName, sqlCm, sqlCn, sqlTrans)
             sqlTrans.Commit()
             Return "Y"
 
@@ -655,12 +661,12 @@ Public Class FrmActMain1Ass
                                        GetCtrlVal("ctl_" & actMain1Ass.TableColName.assWorkUnitNo),
                                        GetCtrlVal("ctl_" & actMain1Ass.TableColName.assWorkUserNo),
                                        GetCtrlVal("ctl_" & actMain1Ass.TableColName.assMemo),
-                                       GetCtrlVal("ctl_" & actMain1Ass.TableColName.assModifyDTime),
-                                       GetCtrlVal("ctl_" & actMain1Ass.TableColName.assModifyUser),
-                                       GetCtrlVal("ctl_" & actMain1Ass.TableColName.acmYear),
-                                       GetCtrlVal("ctl_" & actMain1Ass.TableColName.acmNo),
-                                       GetCtrlVal("ctl_" & actMain1Ass.TableColName.acmNo1),
-                                       GetCtrlVal("ctl_" & actMain1Ass.TableColName.assNo),
+                                       Format(Now(), "yyyy/MM/dd HH:mm:ss"),
+                                       strLoginUserName,
+                                       GetCtrlVal(Grid1dts, "ctl_" & actMain1Ass.TableColName.acmYear),
+                                       GetCtrlVal(Grid1dts, "ctl_" & actMain1Ass.TableColName.acmNo),
+                                       GetCtrlVal(Grid1dts, "ctl_" & actMain1Ass.TableColName.acmNo1),
+                                       GetCtrlVal(Grid1dts, "ctl_" & actMain1Ass.TableColName.assNo),
                                        sqlCm, sqlCn, sqlTrans)
             sqlTrans.Commit()
 
@@ -701,8 +707,8 @@ Public Class FrmActMain1Ass
                                        GetCtrlVal("ctl_" & actMain1Ass.TableColName.assWorkUnitNo),
                                        GetCtrlVal("ctl_" & actMain1Ass.TableColName.assWorkUserNo),
                                        GetCtrlVal("ctl_" & actMain1Ass.TableColName.assMemo),
-                                       GetCtrlVal("ctl_" & actMain1Ass.TableColName.assModifyDTime),
-                                       GetCtrlVal("ctl_" & actMain1Ass.TableColName.assModifyUser),
+                                       Format(Now(), "yyyy/MM/dd HH:mm:ss"),
+                                       strLoginUserName,
                                        sqlCm, sqlCn, sqlTrans)
 
             sqlTrans.Commit()

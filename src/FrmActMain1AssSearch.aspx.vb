@@ -130,7 +130,9 @@ Public Class FrmActMain1AssSearch
             objCol.Add(DBSQLTool.GetSqlParameter("@parAcmMemo", "%" & Defense_XSS.XSSHtmlEncodeV1(ctl_AcmMemo.Text, 0) & "%", SqlDbType.NVarChar))
         End If
 
-        If ctl_OrderSql.Value <> "" Then strSQL &= " Order By " & ctl_OrderSql.Value
+        If DG_actMain1.Columns.Cast(Of DataGridColumn).Any(Function(c) c.SortExpression <> "" AndAlso {c.SortExpression & " ASC", c.SortExpression & " DESC"}.Contains(ctl_OrderSql.Value)) Then
+            strSQL &= " Order By " & ctl_OrderSql.Value
+        End If
 
         Return DBSQLTool.GetDBTable(strSQL, objCol)
     End Function
@@ -217,7 +219,7 @@ Public Class FrmActMain1AssSearch
         Else
             ' Clicking the column already stored in ctl_OrderSql flips its direction; any other
             ' column starts at ascending.
-            If ctl_OrderSql.Value.IndexOf(e.SortExpression) >= 0 Then
+            If ctl_OrderSql.Value.StartsWith(e.SortExpression & " ") Then
                 ' The stored value is the expression followed by " ASC" or " DESC", so "ASC" can
                 ' never sit at position 0.
                 If ctl_OrderSql.Value.IndexOf("ASC") > 0 Then

@@ -105,21 +105,21 @@ Public Class FrmActMain1Group
                 If MyWebTools.ObjCtrlTool.GetCtrlVal(gRow, "CBSelect") = True Then
 
                     '都要先刪除
-                    DB.VelvaVio.DAT.DAL.ActMain1Group.DeleteData(MySessionTools.SessionManager.Default_Year, MyExtensionsTools.ExtenNum.ToMyInteger(MyWebTools.ObjCtrlTool.GetCtrlToolTip(gRow, "lbAcmWordNum")), MyWebTools.ObjCtrlTool.GetCtrlVal(gRow, "lbAcmNo1"), strLoginName, strNow, cmd, cn, trans)
+                    DB.VelvaVio.DAT.DAL.ActMain1Group.DeleteData(intDefAcmYear, MyExtensionsTools.ExtenNum.ToMyInteger(MyWebTools.ObjCtrlTool.GetCtrlToolTip(gRow, "lbAcmWordNum")), MyWebTools.ObjCtrlTool.GetCtrlVal(gRow, "lbAcmNo1"), strLoginName, strNow, cmd, cn, trans)
                     ' After the delete, a row is regrouped only if its source case number parses
                     ' above zero; a blank, zero or non-numeric value leaves the record ungrouped.
                     strAcmSourNo1 = MyWebTools.ObjCtrlTool.GetCtrlVal(gRow, "TBAcmSourNo1")
                     If Val(strAcmSourNo1) > 0 Then
-                        DB.VelvaVio.DAT.DAL.ActMain1Group.InsertData(MySessionTools.SessionManager.Default_Year, MyExtensionsTools.ExtenNum.ToMyInteger(MyWebTools.ObjCtrlTool.GetCtrlToolTip(gRow, "lbAcmWordNum")), MyWebTools.ObjCtrlTool.GetCtrlVal(gRow, "lbAcmNo1"), 0, MyWebTools.ObjCtrlTool.GetCtrlVal(gRow, "TBAcmSourNo1"), strLoginName, strNow, cmd, cn, trans)
+                        DB.VelvaVio.DAT.DAL.ActMain1Group.InsertData(intDefAcmYear, MyExtensionsTools.ExtenNum.ToMyInteger(MyWebTools.ObjCtrlTool.GetCtrlToolTip(gRow, "lbAcmWordNum")), MyWebTools.ObjCtrlTool.GetCtrlVal(gRow, "lbAcmNo1"), 0, MyWebTools.ObjCtrlTool.GetCtrlVal(gRow, "TBAcmSourNo1"), strLoginName, strNow, cmd, cn, trans)
                     End If
                 End If
             Next
 
-            MyWebTools.WebMsgBox.Show("設定完成。")
-
             ' Nothing is committed until every checked row is processed, so one failing row rolls
             ' back the whole save.
             trans.Commit()
+
+            MyWebTools.WebMsgBox.Show("設定完成。")
 
         Catch ex As Exception
 

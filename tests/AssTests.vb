@@ -30,9 +30,9 @@ Public Class AssTests
     End Sub
 
     <Fact>
-    Sub EditSavesTheRow()
-        Open(3).Post("BtnEdit").Post("BtnSave", "ctl_AssMemo", "修改後")
-        Assert.Equal({"修改後"}, Open(3).Column(9))
+    Sub EditSavesTheRowUnderItsNewKey()
+        Open(3).Post("BtnEdit").Post("BtnSave", "ctl_AssMemo", "修改後", "ctl_AssNo", "9")
+        Assert.Equal({"9", "修改後"}, {Open(3).Column(4).Single(), Open(3).Column(9).Single()})
     End Sub
 
     <Fact>
@@ -49,8 +49,8 @@ Public Class AssTests
     End Sub
 
     <Fact>
-    Sub SearchConditionNarrowsTheGrid()
-        Dim f = Open(6).Post("BtnSearch", "ctl_WhereSql", " And (assMemo Like '%碳%')")
+    Sub SearchByMemoNarrowsTheGrid()
+        Dim f = Open(6).Post("BtnSearch", "ctl_WhereSql", "碳")
         Assert.Equal({"碳粉"}, f.Column(9))
         Assert.Equal("碳粉", f.Value("ctl_AssMemo"))
     End Sub

@@ -30,10 +30,13 @@ Public Class GroupTests
     End Sub
 
     <Fact>
-    Sub SaveGroupsTheTickedRows()
+    Sub SaveGroupsTheTickedRowsInThePagesYear()
         Dim f = Open("?acmYear=113&acmNo=10").Post("BtnSearch")
         Assert.Equal("設定完成。", Save(f, "03", "1", "04", "1").Alerts())
         Assert.Equal({"甲", "乙", "丙"}, f.Post("BtnSearch", "ctl_AcmTopNo1", "1").Column(3))
+        f.Open("FrmActMain1Group.aspx?acmYear=112&acmNo=14").Post("BtnSearch")
+        Assert.Equal("設定完成。", Save(f, "03", "1").Alerts())
+        Assert.Equal({"甲", "乙"}, f.Post("BtnSearch", "ctl_AcmTopNo1", "1").Column(3))
     End Sub
 
     <Fact>

@@ -11,14 +11,12 @@ Public Class SiteTests
         Next
     End Sub
 
-    ' The SQL Server stand-in's SQLite error reaches the page as SqlClient's SqlException.
+    ' A database error (an edit onto a key that is taken) reaches the page as SqlClient's
+    ' SqlException and is shown as a message.
     <Fact>
-    Sub BadStatementComesBackAsSqlException()
+    Sub DatabaseErrorIsShown()
         Dim f = New WebForm().Open("FrmActMain1Ass.aspx?acmYear=113&acmNo=20&acmNo1=1")
-        f.Post("BtnSearch", "ctl_WhereSql", " And (noSuchColumn = 1)")
-        Assert.Equal(HttpStatusCode.InternalServerError, f.Status)
-        Assert.Contains("SqlException", f.Html)
-        Assert.Contains("no such column: noSuchColumn", f.Html)
+        Assert.Contains("UNIQUE constraint failed", f.Post("BtnEdit").Post("BtnSave", "ctl_AssNo", "2").Alerts())
     End Sub
 
 End Class
