@@ -32,7 +32,8 @@ Public Class AssTests
     <Fact>
     Sub EditSavesTheRowUnderItsNewKey()
         Open(3).Post("BtnEdit").Post("BtnSave", "ctl_AssMemo", "修改後", "ctl_AssNo", "9")
-        Assert.Equal({"9", "修改後"}, {Open(3).Column(4).Single(), Open(3).Column(9).Single()})
+        Dim f = Open(3)
+        Assert.Equal({"9", "修改後"}, {f.Column(4).Single(), f.Column(9).Single()})
     End Sub
 
     <Fact>
