@@ -15,7 +15,7 @@ Public Class FrmActMain1AssSearch
     '--------------------------------------------------------------------------------------------------初始設定
 #Region "初始設定"
 
-    Private Sub FrmTrlPayForeign_Init(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Init
+    Private Sub FrmActMain1AssSearch_Init(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Init
         CheckAuthentication = True
         CheckSession = True
         AddMetaNoCache = True
