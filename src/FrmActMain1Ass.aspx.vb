@@ -302,7 +302,7 @@ Public Class FrmActMain1Ass
         Dim I As Integer
         Dim strOrderSql As String
         Dim strSortImp As String
-        If ctl_OrderSql.Value = " Then  " Then
+        If ctl_OrderSql.Value = "" Then
             strOrderSql = e.SortExpression & " ASC"
             strSortImp = "▲"
         Else

@@ -213,7 +213,7 @@ Public Class FrmActMain1AssSearch
         Dim strSortExpression As String
         Dim strExpression As String
 
-        If ctl_OrderSql.Value = " Then  " Then
+        If ctl_OrderSql.Value = "" Then
             strSortExpression = e.SortExpression & " ASC"
             strExpression = "▲"
         Else
