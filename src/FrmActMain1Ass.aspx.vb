@@ -38,8 +38,8 @@ Public Class FrmActMain1Ass
 
             LoadDDLDep()
 
-            Dim Urlptc As New UrlTool.GetUrlParams
-            With Urlptc
+            Dim objUrlParams As New UrlTool.GetUrlParams
+            With objUrlParams
                 SetCtrlVal("ctl_" & actMain1Ass.TableColName.acmYear, .GetUrlParam("acmYear") & "")
                 SetCtrlVal("ctl_" & actMain1Ass.TableColName.acmNo, .GetUrlParam("acmNo") & "")
                 SetCtrlVal("ctl_" & actMain1Ass.TableColName.acmNo1, .GetUrlParam("acmNo1") & "")
@@ -536,8 +536,8 @@ Public Class FrmActMain1Ass
                 If UpdateAddData() = "N" Then Exit Sub
 
                 '紀錄新增主鍵
-                Dim Urlptc As New UrlTool.GetUrlParams
-                With Urlptc
+                Dim objUrlParams As New UrlTool.GetUrlParams
+                With objUrlParams
                     intAddAcmYear = Val(Replace(.GetUrlParam("acmYear"), ",", ""))
                     intAddAcmNo = Val(Replace(.GetUrlParam("acmNo"), ",", ""))
                     intAddAcmNo1 = Val(Replace(.GetUrlParam("acmNo1"), ",", ""))
@@ -650,7 +650,7 @@ Public Class FrmActMain1Ass
 
         Try
 
-            Dim Grid1dts As DataGridItem = DG_actMain1Ass.Items(DG_actMain1Ass.SelectedIndex)
+            Dim di As DataGridItem = DG_actMain1Ass.Items(DG_actMain1Ass.SelectedIndex)
 
             DAL.ActMain1Ass.UpdateData(GetCtrlVal("ctl_" & actMain1Ass.TableColName.acmYear),
                                        GetCtrlVal("ctl_" & actMain1Ass.TableColName.acmNo),
@@ -663,10 +663,10 @@ Public Class FrmActMain1Ass
                                        GetCtrlVal("ctl_" & actMain1Ass.TableColName.assMemo),
                                        Format(Now(), "yyyy/MM/dd HH:mm:ss"),
                                        strLoginUserName,
-                                       GetCtrlVal(Grid1dts, "ctl_" & actMain1Ass.TableColName.acmYear),
-                                       GetCtrlVal(Grid1dts, "ctl_" & actMain1Ass.TableColName.acmNo),
-                                       GetCtrlVal(Grid1dts, "ctl_" & actMain1Ass.TableColName.acmNo1),
-                                       GetCtrlVal(Grid1dts, "ctl_" & actMain1Ass.TableColName.assNo),
+                                       GetCtrlVal(di, "ctl_" & actMain1Ass.TableColName.acmYear),
+                                       GetCtrlVal(di, "ctl_" & actMain1Ass.TableColName.acmNo),
+                                       GetCtrlVal(di, "ctl_" & actMain1Ass.TableColName.acmNo1),
+                                       GetCtrlVal(di, "ctl_" & actMain1Ass.TableColName.assNo),
                                        sqlCm, sqlCn, sqlTrans)
             sqlTrans.Commit()
 
