@@ -104,11 +104,6 @@ Namespace DAL
             Return GetDBTable(strSQL, pc, parSqlCm)
         End Function
 
-        ' An empty table with the columns of actMain1Group.
-        Public Shared Function GetEmptyDT() As DataTable
-            Return GetDBTable("Select * From actMain1Group Where 1=0")
-        End Function
-
         ' Groups a case under parAcmSourNo1; a top case number of 0 is kept as none (NULL).
         Public Shared Sub InsertData(parAcmYear As Integer, parAcmNo As Integer, parAcmNo1 As Integer, parAcmTopNo1 As Integer, parAcmSourNo1 As Integer,
                                      parModifyUser As String, parModifyDTime As String,

@@ -392,9 +392,7 @@ Public Class FrmActMain1Ass
                                    Optional ByRef parSqlTrans As SqlClient.SqlTransaction = Nothing
                                   )
 
-        Dim dtGrid As New DataTable
-
-        dtGrid = LoadGrid1Data(parAcmYear, parAcmNo, parAcmNo1, parAssNo)
+        Dim dtGrid As DataTable = LoadGrid1Data(parAcmYear, parAcmNo, parAcmNo1, parAssNo)
 
         With dtGrid
             If .Rows.Count > 0 Then
@@ -416,9 +414,7 @@ Public Class FrmActMain1Ass
                                   Optional ByVal parAssNo As Integer = 0
                                   )
 
-        Dim dtGrid As New DataTable
-
-        dtGrid = LoadGrid1Data(parAcmYear)
+        Dim dtGrid As DataTable = LoadGrid1Data(parAcmYear)
 
         With dtGrid
             If .Rows.Count > 0 Then
@@ -597,7 +593,6 @@ Public Class FrmActMain1Ass
     Private Function CheckAllInputData()
 
         Dim strReturnCode As String
-        Dim blnInputError As Boolean = False '輸入資料檢核有錯時設為True
 
         If strReturnCode = "" Then
             strReturnCode = "OK"

@@ -92,7 +92,7 @@ Public Class FrmActMain1AssSearch
         ' The index comes from the original position, so names stay unique even when empty entries
         ' are skipped; "A,,B" gives @parAcmKidNum0 and @parAcmKidNum2.
         For intK = 0 To UBound(strArray) Step 1
-            If strArray(intK).ToString <> "" Then
+            If strArray(intK) <> "" Then
                 If strKidParams <> Nothing Then
                     strKidParams &= ","
                 End If

@@ -90,13 +90,12 @@ Public Class FrmActMain1Group
         Dim trans As SqlClient.SqlTransaction
         Dim cmd As SqlClient.SqlCommand
         Dim blnConnExist As Boolean, strLoginName As String, strNow As String
-        Dim dt1 As DataTable, dr1 As DataRow, strAcmSourNo1 As String
+        Dim strAcmSourNo1 As String
 
         blnConnExist = CheckConnection(cmd, trans, cn)
         strLoginName = MySessionTools.SessionManager.Login_UserName
         ' Every row in one save gets the same timestamp.
         strNow = Format(Now(), "yyyy/MM/dd HH:mm:ss")
-        dt1 = DB.VelvaVio.DAT.DAL.ActMain1Group.GetEmptyDT
 
         Try
 
@@ -110,7 +109,7 @@ Public Class FrmActMain1Group
                     ' above zero; a blank, zero or non-numeric value leaves the record ungrouped.
                     strAcmSourNo1 = MyWebTools.ObjCtrlTool.GetCtrlVal(gRow, "TBAcmSourNo1")
                     If Val(strAcmSourNo1) > 0 Then
-                        DB.VelvaVio.DAT.DAL.ActMain1Group.InsertData(intDefAcmYear, MyExtensionsTools.ExtenNum.ToMyInteger(MyWebTools.ObjCtrlTool.GetCtrlToolTip(gRow, "lbAcmWordNum")), MyWebTools.ObjCtrlTool.GetCtrlVal(gRow, "lbAcmNo1"), 0, MyWebTools.ObjCtrlTool.GetCtrlVal(gRow, "TBAcmSourNo1"), strLoginName, strNow, cmd, cn, trans)
+                        DB.VelvaVio.DAT.DAL.ActMain1Group.InsertData(intDefAcmYear, MyExtensionsTools.ExtenNum.ToMyInteger(MyWebTools.ObjCtrlTool.GetCtrlToolTip(gRow, "lbAcmWordNum")), MyWebTools.ObjCtrlTool.GetCtrlVal(gRow, "lbAcmNo1"), 0, strAcmSourNo1, strLoginName, strNow, cmd, cn, trans)
                     End If
                 End If
             Next
